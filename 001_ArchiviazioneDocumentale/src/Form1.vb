@@ -922,7 +922,7 @@ Public Class Form1
                         no_modify = record.Item("no_modify")
                         nome_app = record.Item("nome_app")
                         modello = record.Item("modello")
-                        If Not no_import Then
+                        If no_import = 0 Then
                             leggi_date_file(attach_dir & "\" & nomefile, datamodif, dataorig)
                         Else
                             leggi_date_file(nomefileorig, datamodif, dataorig)

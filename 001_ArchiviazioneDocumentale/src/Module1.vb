@@ -82,6 +82,7 @@ Module Module1
         Dim currentDomain As AppDomain
         currentDomain = AppDomain.CurrentDomain
         AddHandler currentDomain.UnhandledException, AddressOf MYExHandler
+        AddHandler Application.ThreadException, AddressOf MYThreadHandler
     End Sub
 
     Sub MYExHandler(ByVal sender As Object, ByVal e As UnhandledExceptionEventArgs)

@@ -127,9 +127,9 @@ Public Module ToUtils
             Loop
             ' An empty message still yields the literal '' and the row is inserted.
             If sBlocco = "" Then
-                sBlocco = sBlocco & "'" & Left(strErr.Replace("'", "''"), l) & "'"
+                sBlocco = sBlocco & "'" & Left(strErr, l).Replace("'", "''") & "'"
             Else
-                sBlocco = sBlocco & " + '" & Left(strErr.Replace("'", "''"), l) & "'"
+                sBlocco = sBlocco & " + '" & Left(strErr, l).Replace("'", "''") & "'"
             End If
             sql = "insert into error " & _
                 "(data, ora, errore, macchina, tipolog, utente, programma) " & _
