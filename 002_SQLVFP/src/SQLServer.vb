@@ -110,6 +110,7 @@ Public Class SQLServer
                     rArrayList.Add(record)
                 End While
             End If
+            dr.Close()
         Catch ex As OleDbException
             Me.lastError = "Errore eseguendo la query di selezione." & vbCr & sqlStr & vbCr & ex.Message
             Return Nothing
