@@ -88,10 +88,14 @@ Module Aiuto
             End Sub)
         t.SetApartmentState(ApartmentState.STA)
         t.Start()
-        Assert.True(t.Join(120000), "le finestre non si sono chiuse")
+        Assert.True(t.Join(40000), "le finestre non si sono chiuse")
         If errore IsNot Nothing Then Throw New Exception("passo non riuscito", errore)
         Assert.Equal(0, coda.Count)
     End Sub
+
+    Function Discendenti(ByVal padre As Control) As IEnumerable(Of Control)
+        Return padre.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Discendenti(c)))
+    End Function
 
     Function Trova(ByVal f As Form, ByVal nome As String) As Control
         Dim trovati As Control() = f.Controls.Find(nome, True)
@@ -140,11 +144,7 @@ Module Aiuto
     Function Rispondi(ByVal risposta As DialogResult, Optional ByVal testo As String = Nothing) As Func(Of Form, Boolean)
         Return Function(f)
                    If f.Name = "Form1" OrElse f.Name.StartsWith("Dialog_") Then Return False
-                   If testo IsNot Nothing Then
-                       For Each c As Control In f.Controls
-                           If TypeOf c Is TextBox Then c.Text = testo
-                       Next
-                   End If
+                   If testo IsNot Nothing Then Discendenti(f).OfType(Of TextBox).First().Text = testo
                    f.DialogResult = risposta
                    Return True
                End Function
@@ -154,16 +154,8 @@ Module Aiuto
     ''' Mono danno il percorso con "/": il nome del file segue "\", come su Windows.
     Function ScegliFile(ByVal percorso As String) As Func(Of Form, Boolean)
         Return Function(f)
-                   Dim nome As ComboBox = Nothing, conferma As Button = Nothing
-                   Dim cerca As Action(Of Control) = Nothing
-                   cerca = Sub(padre)
-                               For Each c As Control In padre.Controls
-                                   If TypeOf c Is ComboBox AndAlso DirectCast(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then nome = c
-                                   If TypeOf c Is Button AndAlso (c.Text = "&Open" OrElse c.Text = "&Save") Then conferma = c
-                                   cerca(c)
-                               Next
-                           End Sub
-                   cerca(f)
+                   Dim nome As ComboBox = Discendenti(f).OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+                   Dim conferma As Button = Discendenti(f).OfType(Of Button).FirstOrDefault(Function(c) c.Text.Replace("&", "") = "Open" OrElse c.Text.Replace("&", "") = "Save")
                    If nome Is Nothing OrElse conferma Is Nothing Then Return False
                    nome.Text = percorso
                    f.BeginInvoke(New Action(AddressOf conferma.PerformClick))

@@ -5,7 +5,7 @@ set -euo pipefail
 if [ -z "${DISPLAY:-}" ]; then exec xvfb-run -a -s "-screen 0 1280x1024x24" bash "$0" "$@"; fi
 top=$(cd "$(dirname "$0")/.." && pwd)
 cd "$top"
-dotnet build ArchiviazioneDocumentale.slnx -nologo -v q
+dotnet build ArchiviazioneDocumentale.slnx -nologo -v q -clp:ErrorsOnly
 runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 export MONO_IOMAP=all PATH="$top/stubs/bin:$PATH" HOME=$(mktemp -d) XDG_OPEN_LOG=$(mktemp)
 set +e
