@@ -119,7 +119,7 @@ Public Class ArchivioTest
 
     Private Sub DocumentoConProgramma(ByVal nome As String)
         Dim file As String = Origine(nome)
-        Esegui(cartellaTo & "/dbfs", "update arc_doc set nome_orig = '" & file & "', no_import = 1, nome_app = '" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/bin/xdg-open") & "' where nome_file = '" & nome & "'")
+        Esegui(cartellaTo & "/dbfs", "update arc_doc set nome_orig = '" & file & "', no_import = 1, nome_app = '" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/xdg/xdg-open") & "' where nome_file = '" & nome & "'")
     End Sub
 
     <Fact>

@@ -7,7 +7,7 @@ top=$(cd "$(dirname "$0")/.." && pwd)
 cd "$top"
 dotnet build ArchiviazioneDocumentale.slnx -nologo -v q -clp:ErrorsOnly
 runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
-export MONO_IOMAP=all PATH="$top/stubs/bin:$PATH" HOME=$(mktemp -d) XDG_OPEN_LOG=$(mktemp)
+export MONO_IOMAP=all PATH="$top/stubs/xdg:$PATH" HOME=$(mktemp -d) XDG_OPEN_LOG=$(mktemp)
 set +e
 mono "$runner" tests/bin/Debug/net48/Tests.dll -noshadow -parallel none "$@" | tee /tmp/xunit.out
 rc=${PIPESTATUS[0]}
