@@ -44,6 +44,8 @@ Public Class ServizioTest
             Assert.Equal(#3/4/1986 5:06:07 AM#, clienti(0)("nato"))
             Assert.Equal("", clienti(1)("nome"))
             Assert.True(IsDBNull(clienti(1)("eta")))
+            ' una lettura fallita chiude il suo reader: la connessione resta usabile
+            Assert.Null(s.executeSQLQuery("select eta, eta from clienti"))
             Assert.True(s.isRecordPresent("select * from clienti where eta = 40"))
             Assert.False(s.isRecordPresent("select * from clienti where eta = 41"))
             Assert.False(s.executeSQLnoQuery("insert into fornitori values (1)"))

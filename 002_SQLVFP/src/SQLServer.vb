@@ -110,13 +110,14 @@ Public Class SQLServer
                     rArrayList.Add(record)
                 End While
             End If
-            dr.Close()
         Catch ex As OleDbException
             Me.lastError = "Errore eseguendo la query di selezione." & vbCr & sqlStr & vbCr & ex.Message
             Return Nothing
         Catch ex As Exception
             Me.lastError = "Errore eseguendo la query di selezione." & vbCr & sqlStr & vbCr & ex.Message
             Return Nothing
+        Finally
+            If dr IsNot Nothing Then dr.Close()
         End Try
         Return rArrayList
     End Function

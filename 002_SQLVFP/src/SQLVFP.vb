@@ -185,6 +185,8 @@ Public Class SQLVFP
         Catch ex As Exception
             Me.lastError = "Errore eseguendo la query OLEDB di selezione." & vbCr & sqlStr & vbCr & ex.Message
             Return Nothing
+        Finally
+            If dr IsNot Nothing Then dr.Close()
         End Try
         Return rArrayList
     End Function
@@ -240,7 +242,9 @@ Public Class SQLVFP
                     record = New Collection
                     ' After the first kept row, both sides come from getFieldValueOdbc, so string
                     ' values are compared trimmed.
-                    If Not (colValue = Me.getFieldValueOdbc(dr, column)) Then
+                    ' A null differs from any value and equals another null.
+                    valore = Me.getFieldValueOdbc(dr, column)
+                    If If(IsDBNull(colValue) Or IsDBNull(valore), colValue IsNot valore, Not (colValue = valore)) Then
                         colValue = Me.getFieldValueOdbc(dr, column)
                         For idxField = 0 To dr.FieldCount - 1
                             valore = Me.getFieldValueOdbc(dr, idxField)
@@ -257,6 +261,8 @@ Public Class SQLVFP
         Catch ex As Exception
             Me.lastError = "Errore eseguendo la query ODBC di selezione." & vbCr & sqlStr & vbCr & ex.Message
             Return Nothing
+        Finally
+            If dr IsNot Nothing Then dr.Close()
         End Try
         Return rArrayList
     End Function
@@ -312,6 +318,8 @@ Public Class SQLVFP
         Catch ex As Exception
             Me.lastError = "Errore eseguendo la query ODBC di selezione." & vbCr & sqlStr & vbCr & ex.Message
             Return Nothing
+        Finally
+            If dr IsNot Nothing Then dr.Close()
         End Try
         Return rArrayList
     End Function
@@ -359,6 +367,8 @@ Public Class SQLVFP
         Catch ex As Exception
             Me.lastError = "Errore eseguendo la query ODBC di selezione." & vbCr & sqlStr & vbCr & ex.Message
             Return Nothing
+        Finally
+            If dr IsNot Nothing Then dr.Close()
         End Try
         Return rCollection
     End Function

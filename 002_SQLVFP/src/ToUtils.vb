@@ -48,7 +48,7 @@ Public Module ToUtils
     ''' Appends one line to &lt;exe folder&gt;\filename.log. Any exception is swallowed and the
     ''' result is False.
     ''' </summary>
-    Public Function TOWriteLog(ByVal logstr As String, ByVal filename As String, Optional ByVal ErrInfo As String = "") As Boolean
+    Public Function TOWriteLog(ByVal logstr As String, ByVal filename As String, Optional ByRef ErrInfo As String = "") As Boolean
         Dim streamw As System.IO.StreamWriter
         TOWriteLog = False
         Try
@@ -96,7 +96,7 @@ Public Module ToUtils
         Dim flagReturn As Boolean = False
         Try
             ' wasPassed is True only for an object created here, and only that one is disposed
-            ' at the end. An object passed in stays open.
+            ' before returning. An object passed in stays open.
             If sqlObj Is Nothing Then
                 sqlObj = New SQLVFP
                 wasPassed = True
@@ -105,6 +105,10 @@ Public Module ToUtils
             ' is inserted.
             If Not sqlObj.preparaPreQuery(pathDbf, False) Then
                 TOWriteLog("Errore:" & sqlObj.getLastError(), My.Application.Info.AssemblyName)
+                If wasPassed Then
+                    sqlObj.disposeAll()
+                    sqlObj = Nothing
+                End If
                 Return False
             End If
             ' One Now value feeds both data and ora, so the two columns always agree.
@@ -289,8 +293,8 @@ Public Module ToUtils
     End Function
 
     Public Function getDataForTO(ByRef data As Date) As String
-        ' "/" and ":" in a custom format take the current culture's separators.
-        Return data.ToString("MM/dd/yyyy")
+        ' The invariant culture keeps "/" whatever the current culture's date separator.
+        Return data.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Public Function getOraForTO(ByRef Ora As Date) As String
