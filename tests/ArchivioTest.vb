@@ -104,9 +104,14 @@ Public Class ArchivioTest
                                   Assert.Equal(Year(Now), Year(Griglia(f).Rows(0).Cells(3).Value))
                               End Sub),
                      Clicca("B_new_doc"), Rispondi(DialogResult.OK, "Copia"),
+                     Verifica(Sub(f) Assert.Equal("frx", IO.File.ReadAllText(cartellaTo & "/modelli/scheda_2.frx"))),
+                     Seleziona(1), Clicca("B_del_doc"), Rispondi(DialogResult.Yes),
                      Clicca("B_esci"))
         Assert.Equal("frt", IO.File.ReadAllText(cartellaTo & "/modelli/scheda.frt"))
-        Assert.Equal("frx", IO.File.ReadAllText(cartellaTo & "/modelli/scheda_2.frx"))
+        ' Elimina di un documento non importato cancella il file d'origine e il suo .frt
+        Assert.False(IO.File.Exists(cartellaTo & "/modelli/scheda_2.frx"))
+        Assert.False(IO.File.Exists(cartellaTo & "/modelli/scheda_2.frt"))
+        Assert.Equal(1, Documenti("M", "1").Count)
         Dim riga As Collection = Documenti("M", "1")(0)
         Assert.Equal(destinazione, riga("nome_orig"))
         Assert.Equal(1, CInt(riga("no_import")))
@@ -138,11 +143,18 @@ Public Class ArchivioTest
         Archivia(cartellaTo, "V", "1", "a.txt")
         Archivia(cartellaTo, "V", "1", "b.rep")
         DocumentoConProgramma("b.rep")
+        ' archiviato, con un programma: Vedi lo apre dagli allegati (qui è un eseguibile)
+        Archivia(cartellaTo, "V", "1", "vedi.sh")
+        IO.File.WriteAllText(Allegati(cartellaTo, "V", "1") & "/vedi.sh", "#!/bin/sh" & vbLf & "echo ""$0"" >> ""$XDG_OPEN_LOG""" & vbLf)
+        Process.Start("chmod", "+x """ & Allegati(cartellaTo, "V", "1") & "/vedi.sh""").WaitForExit()
+        Esegui(cartellaTo & "/dbfs", "update arc_doc set nome_app = 'programma' where nome_file = 'vedi.sh'")
         ConOperatore(Apri("V", "1"),
-                     Seleziona(0), Clicca("B_vedi_doc"), Rispondi(DialogResult.OK), Seleziona(1), Clicca("B_vedi_doc"), Clicca("B_esci"))
+                     Seleziona(0), Clicca("B_vedi_doc"), Rispondi(DialogResult.OK), Seleziona(1), Clicca("B_vedi_doc"),
+                     Seleziona(2), Clicca("B_vedi_doc"), Clicca("B_esci"))
         Threading.Thread.Sleep(1000)
         Assert.True(IO.File.Exists(cartellaTo & "/tmp/a.txt"))
         Assert.Contains("origine\tmp_b.rep", Aperti())
+        Assert.Contains("vedi.sh", Aperti())
         Assert.False(IO.File.Exists(cartellaTo & "/origine/tmp_b.rep"))
     End Sub
 
@@ -211,9 +223,9 @@ Public Class ArchivioTest
                                   Dim g As DataGridView = Griglia(f)
                                   g.CurrentCell = g.Rows(0).Cells(1)
                                   g.BeginEdit(True)
-                                  g.EditingControl.Text = "prima nota"
+                                  g.EditingControl.Text = "prima ""nota"""
                                   g.EndEdit()
-                                  Assert.Equal("prima nota", Documenti("G", "1")(0)("note_doc"))
+                                  Assert.Equal("prima ""nota""", Documenti("G", "1")(0)("note_doc"))
                               End Sub),
                      Clicca("B_esci"))
     End Sub
@@ -232,9 +244,10 @@ Public Class ArchivioTest
     <Fact>
     Sub FunzioniChiamateDalSistema()
         archivio.imposta_variabili(cartellaTo, "S", "1", 1, "mario")
-        Dim file As String = Origine("Scheda.TXT")
-        Assert.True(archivio.scrivi_in_arc_doc("S", "1", "Scheda.TXT", file, "nota", False, True, "mario", False))
-        Assert.Equal(1, archivio.cerca_doc("S", "1", "scheda.txt", file.ToUpper()))
+        Dim file As String = Origine("L'atto.TXT")
+        Assert.True(archivio.scrivi_in_arc_doc("S", "1", "L'atto.TXT", file, "nota ""breve""", False, True, "mario", False))
+        Assert.Equal("nota ""breve""", Documenti("S", "1")(0)("note_doc"))
+        Assert.Equal(1, archivio.cerca_doc("S", "1", "l'atto.txt", file.ToUpper()))
         Assert.Equal(0, archivio.cerca_doc("S", "1", "altro.txt", file))
         Archivia(cartellaTo, "S", "2", "a.txt")
         Archivia(cartellaTo, "S", "2", "b.txt")
@@ -242,14 +255,20 @@ Public Class ArchivioTest
         Dim lista As String = Nothing
         Assert.Equal(2, archivio.many_doc("S", "2", lista))
         Assert.Equal("a.txt" & vbCr & "b.txt" & vbCr, lista)
-        Assert.True(archivio.move_all_doc("S", "2", "S", "3", "spostati"))
+        Assert.True(archivio.move_all_doc("S", "2", "S", "3", "spostati ""qui"""))
         Assert.False(Directory.Exists(Allegati(cartellaTo, "S", "2")))
         Assert.True(IO.File.Exists(Allegati(cartellaTo, "S", "3") & "/a(0).txt"))
         Assert.Equal(3, archivio.many_doc("S", "3"))
-        Assert.Equal("spostati", Documenti("S", "3")(2)("note_doc"))
+        Assert.Equal("spostati ""qui""", Documenti("S", "3")(2)("note_doc"))
         Assert.True(archivio.bomba_doc("S", "3"))
         Assert.Equal(0, archivio.many_doc("S", "3"))
         Assert.False(Directory.Exists(Allegati(cartellaTo, "S", "3")))
+        ' un codice con le virgolette cancella solo i suoi documenti
+        Archivia(cartellaTo, "S", "4""", "a.txt")
+        Archivia(cartellaTo, "S", "4", "a.txt")
+        Assert.True(archivio.bomba_doc("S", "4"""))
+        Assert.Equal(0, archivio.many_doc("S", "4"""))
+        Assert.Equal(1, archivio.many_doc("S", "4"))
     End Sub
 
     <Fact>

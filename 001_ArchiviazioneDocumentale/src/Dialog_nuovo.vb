@@ -30,8 +30,8 @@ Public Class Dialog_nuovo
     End Sub
 
     ''' <summary>
-    ''' The program buttons start disabled in the designer and are only ever enabled here, so they
-    ''' become clickable once any text is typed and stay enabled even if the field is emptied again.
+    ''' The program buttons start disabled in the designer and are enabled here only while the
+    ''' file name field holds some text.
     ''' </summary>
     Private Sub T_Nome_file_TextChanged(ByVal sender As System.Object, _
     ByVal e As System.EventArgs) Handles T_Nome_file.TextChanged
@@ -39,28 +39,28 @@ Public Class Dialog_nuovo
         ' Each button is enabled only when its own flag is true, so a program whose flag is false
         ' can never be picked.
         If excell_present Then
-            Excel_newButton.Enabled = True
+            Excel_newButton.Enabled = T_Nome_file.Text <> ""
         End If
 
         If word_present Then
-            Word_newButton.Enabled = True
+            Word_newButton.Enabled = T_Nome_file.Text <> ""
         End If
 
         If power_present Then
-            PowerPoint_newButton.Enabled = True
+            PowerPoint_newButton.Enabled = T_Nome_file.Text <> ""
         End If
 
         If publisher_present Then
-            Publisher_newButton.Enabled = True
+            Publisher_newButton.Enabled = T_Nome_file.Text <> ""
         End If
 
 
         If opendoc_present Then
-            Write_newButton.Enabled = True
+            Write_newButton.Enabled = T_Nome_file.Text <> ""
         End If
 
         If openxls_present Then
-            Calc_newButton.Enabled = True
+            Calc_newButton.Enabled = T_Nome_file.Text <> ""
         End If
 
     End Sub

@@ -597,8 +597,8 @@ Public Class Form1
         Dim row As Integer = DG_Nomi_File_arc.CurrentRow.Index
         nomefile_arc = DG_Nomi_File_arc.Rows(row).Cells(0).Value
         Dim bnoimport As Boolean
-        Dim nomeapp = DG_Nomi_File_arc.Rows(row).Cells(10).Value
-        If Trim(nomeapp) <> "" Then
+        Dim noimport = DG_Nomi_File_arc.Rows(row).Cells(8).Value
+        If noimport Then
             nomefile_arc = DG_Nomi_File_arc.Item(6, row).Value.ToString
             bnoimport = True
         Else
@@ -675,9 +675,9 @@ Public Class Form1
         nomefile_local = nomefile_arc.Replace(filename, filename_local)
         nomefilefrl_local = nomefile_local.Replace(exten, ".frt")
         Try
-            If exten = ".frx" Then FileCopy(nomefilefrl, nomefilefrl_local)
-            FileCopy(nomefile_arc, nomefile_local)
             If bnoimport Then
+                If exten = ".frx" Then FileCopy(nomefilefrl, nomefilefrl_local)
+                FileCopy(nomefile_arc, nomefile_local)
                 Shell(nomeapp & " " & Chr(34) & nomefile_local & Chr(34), AppWinStyle.MinimizedFocus, True)
                 Kill(nomefile_local)
                 If File.Exists(nomefilefrl_local) Then Kill(nomefilefrl_local)
@@ -892,8 +892,8 @@ Public Class Form1
             s_app = New SQLVFP.SQLVFP
             s_app.InstanziaOdbc(tablePath)
             s_app.ApriConnessioneOdbc()
-            sql = "select nome_file, data_creaz, data_last, nome_orig, note_doc, utente, macchina, no_delete, no_import, no_modify, nome_app, modello from arc_doc where tipo='" & tipo & "' and codice='" & codice & "'"
-            array1 = s_app.executeSQLQueryOdbc(sql)
+            sql = "select nome_file, data_creaz, data_last, nome_orig, note_doc, utente, macchina, no_delete, no_import, no_modify, nome_app, modello from arc_doc where tipo=? and codice=?"
+            array1 = s_app.executeSQLQueryOdbc(sql, False, tipo, codice)
             nomefile = ""
             datamodif = ""
             dataorig = ""
@@ -931,8 +931,8 @@ Public Class Form1
                         Dim s_dataorig As String = ToUtils.getDataForTO(data_file)
                         s_dataorig = s_dataorig & dataorig.Substring(10)
                         s_dataorig = s_dataorig.Replace(".", ":")
-                        sql1 = "update arc_doc SET data_last={" & s_dataorig & "} where nome_file=" & Chr(34) & nomefile & Chr(34)
-                        s_app.executeSQLQueryOdbc(sql1)
+                        sql1 = "update arc_doc SET data_last={" & s_dataorig & "} where nome_file=? and tipo=? and codice=?"
+                        s_app.executeSQLQueryOdbc(sql1, False, nomefile, tipo, codice)
                         _grid.Rows.Add(nomefile, noteout, datamodif, dataorig, utente, macchina, nomefileorig, no_delete, no_import, no_modify, nome_app, modello)
                     Next
 
@@ -948,6 +948,7 @@ Public Class Form1
             s_app.ChiudiConnessioneOdbc()
             s_app = Nothing
         Catch ex As Exception
+            s_app.disposeAll()
             Generale.WriteLog("Errore: " & ex.ToString & "-> " & sql, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             Carica_lista = False
             Generale.WriteLog("sottoprocesso Carica_lista terminato" & vbCr, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
@@ -975,8 +976,8 @@ Public Class Form1
             s_app = New SQLVFP.SQLVFP
             s_app.InstanziaOdbc(tablePath)
             s_app.ApriConnessioneOdbc()
-            sql = "insert into arc_doc (tipo, codice, nome_file, data_creaz, data_last, nome_orig, note_doc, utente, macchina, no_delete, no_import,no_modify,nome_app,modello) values (" & Chr(34) & tipo & Chr(34) & ", " & Chr(34) & codice & Chr(34) & ", " & Chr(34) & nomefile & Chr(34) & ", {" & s_datacreaz & "}, {" & s_datamodif & "}, " & Chr(34) & nomefileorig & Chr(34) & ", " & Chr(34) & Chr(34) & "," & Chr(34) & Utente & Chr(34) & ", " & Chr(34) & PC_Name & Chr(34) & ",0,0,0," & Chr(34) & " " & Chr(34) & "," & Chr(34) & " " & Chr(34) & ")"
-            s_app.executeSQLnoQueryOdbc(sql)
+            sql = "insert into arc_doc (tipo, codice, nome_file, data_creaz, data_last, nome_orig, note_doc, utente, macchina, no_delete, no_import,no_modify,nome_app,modello) values (?, ?, ?, {" & s_datacreaz & "}, {" & s_datamodif & "}, ?, " & Chr(34) & Chr(34) & ",?, ?,0,0,0," & Chr(34) & " " & Chr(34) & "," & Chr(34) & " " & Chr(34) & ")"
+            s_app.executeSQLnoQueryOdbc(sql, tipo, codice, nomefile, nomefileorig, Utente, PC_Name)
             If s_app.getLastError Is Nothing = False Then
                 Generale.WriteLog("Errore: " & s_app.getLastError, "E", True, Prefisso_log, S_log, T_log, percorso, Mia_App)
                 metti_in_lista = False
@@ -985,6 +986,7 @@ Public Class Form1
             s_app.ChiudiConnessioneOdbc()
             s_app = Nothing
         Catch ex As Exception
+            s_app.disposeAll()
             Generale.WriteLog("Errore: " & ex.ToString & "-> " & sql, "E", True, Prefisso_log, S_log, T_log, percorso, Mia_App)
             metti_in_lista = False
             Generale.WriteLog("sottoprocesso metti_in_lista terminato" & vbCr, "E", True, Prefisso_log, S_log, T_log, percorso, Mia_App)
@@ -1001,8 +1003,8 @@ Public Class Form1
             s_app = New SQLVFP.SQLVFP
             s_app.InstanziaOdbc(tablePath)
             s_app.ApriConnessioneOdbc()
-            sql = "update arc_doc SET tipo = " & Chr(34) & tipo & Chr(34) & ",codice= " & Chr(34) & codice & Chr(34) & ",nome_file=" & Chr(34) & nome_file & Chr(34) & " where nome_file= " & Chr(34) & exp_doc & Chr(34) & " and tipo=" & Chr(34) & exp_tipo & Chr(34) & " and codice=" & Chr(34) & exp_codice & Chr(34)
-            s_app.executeSQLnoQueryOdbc(sql)
+            sql = "update arc_doc SET tipo = ?,codice= ?,nome_file=? where nome_file= ? and tipo=? and codice=?"
+            s_app.executeSQLnoQueryOdbc(sql, tipo, codice, nome_file, exp_doc, exp_tipo, exp_codice)
             If s_app.getLastError Is Nothing = False Then
                 Generale.WriteLog("Errore: " & s_app.getLastError, "E", True, Prefisso_log, S_log, T_log, percorso, Mia_App)
                 exp_in_lista = False
@@ -1011,6 +1013,7 @@ Public Class Form1
             s_app.ChiudiConnessioneOdbc()
             s_app = Nothing
         Catch ex As Exception
+            s_app.disposeAll()
             Generale.WriteLog("Errore: " & ex.ToString & "-> " & sql, "E", True, Prefisso_log, S_log, T_log, percorso, Mia_App)
             exp_in_lista = False
             Generale.WriteLog("sottoprocesso exp_in_lista terminato" & vbCr, "E", True, Prefisso_log, S_log, T_log, percorso, Mia_App)
@@ -1042,8 +1045,8 @@ Public Class Form1
                     note_out = _grid.Item(1, y).Value.ToString
                     note_out = note_out.Replace(vbCrLf, vbCr)
                 End If
-                sql = "update arc_doc SET note_doc=" & Chr(34) & note_out & Chr(34) & " where nome_file= " & Chr(34) & nomefile & Chr(34) & " and tipo=" & Chr(34) & tipo & Chr(34) & " and codice=" & Chr(34) & codice & Chr(34)
-                array1 = s_app.executeSQLQueryOdbc(sql)
+                sql = "update arc_doc SET note_doc=? where nome_file= ? and tipo=? and codice=?"
+                array1 = s_app.executeSQLQueryOdbc(sql, False, note_out, nomefile, tipo, codice)
             Next
             If s_app.getLastError Is Nothing = False Then
                 Generale.WriteLog("Errore: " & s_app.getLastError, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
@@ -1053,6 +1056,7 @@ Public Class Form1
             s_app.ChiudiConnessioneOdbc()
             s_app = Nothing
         Catch ex As Exception
+            s_app.disposeAll()
             Generale.WriteLog("Errore: " & ex.ToString & "-> " & sql, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             Aggiorna_note = False
             Generale.WriteLog("sottoprocesso aggiorna_note terminato" & vbCr, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
@@ -1069,8 +1073,8 @@ Public Class Form1
             s_app = New SQLVFP.SQLVFP
             s_app.InstanziaOdbc(table_path)
             s_app.ApriConnessioneOdbc()
-            sql = "update usr_prefs SET arcdocpath=" & Chr(34) & last_path & Chr(34)
-            array1 = s_app.executeSQLQueryOdbc(sql)
+            sql = "update usr_prefs SET arcdocpath=?"
+            array1 = s_app.executeSQLQueryOdbc(sql, False, last_path)
             If s_app.getLastError Is Nothing = False Then
                 Generale.WriteLog("Errore: " & s_app.getLastError, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
                 Aggiorna_prefs = False
@@ -1079,6 +1083,7 @@ Public Class Form1
             s_app.ChiudiConnessioneOdbc()
             s_app = Nothing
         Catch ex As Exception
+            s_app.disposeAll()
             Generale.WriteLog("Errore: " & ex.ToString & "-> " & sql, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             Aggiorna_prefs = False
             Generale.WriteLog("sottoprocesso aggiorna_prefs terminato" & vbCr, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
@@ -1107,11 +1112,11 @@ Public Class Form1
             s_app.InstanziaOdbc(tablePath)
             s_app.ApriConnessioneOdbc()
             If noimport Then
-                sql = "delete from arc_doc where tipo=" & Chr(34) & tipo & Chr(34) & " and codice=" & Chr(34) & codice & Chr(34) & " and nome_orig= " & Chr(34) & nome & Chr(34)
+                sql = "delete from arc_doc where tipo=? and codice=? and nome_orig= ?"
             Else
-                sql = "delete from arc_doc where tipo=" & Chr(34) & tipo & Chr(34) & " and codice=" & Chr(34) & codice & Chr(34) & " and nome_file= " & Chr(34) & nome & Chr(34)
+                sql = "delete from arc_doc where tipo=? and codice=? and nome_file= ?"
             End If
-            array1 = s_app.executeSQLQueryOdbc(sql)
+            array1 = s_app.executeSQLQueryOdbc(sql, False, tipo, codice, nome)
             If noimport Then
                 filename = nome.Substring(nome.LastIndexOf("\") + 1)
                 exten = nome.Substring(Len(nome) - 4)
@@ -1132,6 +1137,7 @@ Public Class Form1
             s_app.ChiudiConnessioneOdbc()
             s_app = Nothing
         Catch ex As Exception
+            s_app.disposeAll()
             Generale.WriteLog("Errore: " & ex.ToString & "-> " & sql, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             Generale.WriteLog("sottoprocesso Carica_lista terminato" & vbCr, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             Return Nothing
@@ -1147,8 +1153,8 @@ Public Class Form1
             s_app = New SQLVFP.SQLVFP
             s_app.InstanziaOdbc(tablePath)
             s_app.ApriConnessioneOdbc()
-            sql = "select nome_file from arc_doc where tipo='" & exp_tipo & "' and codice='" & exp_codice & "'"
-            array1 = s_app.executeSQLQueryOdbc(sql)
+            sql = "select nome_file from arc_doc where tipo=? and codice=?"
+            array1 = s_app.executeSQLQueryOdbc(sql, False, exp_tipo, exp_codice)
             If array1 Is Nothing = False Then
                 If array1.Count > 0 Then
                     For i = 0 To array1.Count - 1
@@ -1157,8 +1163,8 @@ Public Class Form1
                         exp_doc = nome_file
                         Dim file_orig As String = percorso & "\attachments\Archiviazione Documentale\" & exp_tipo & "\" & exp_codice & "\" & nome_file
                         importa(file_orig)
-                        sql1 = "update arc_doc SET tipo = " & Chr(34) & tipo & Chr(34) & ",codice= " & Chr(34) & codice & Chr(34) & ",nome_file=" & Chr(34) & nome_file & Chr(34) & " where nome_file= " & Chr(34) & exp_doc & Chr(34) & " and tipo=" & Chr(34) & exp_tipo & Chr(34) & " and codice=" & Chr(34) & exp_codice & Chr(34)
-                        s_app.executeSQLnoQueryOdbc(sql1)
+                        sql1 = "update arc_doc SET tipo = ?,codice= ?,nome_file=? where nome_file= ? and tipo=? and codice=?"
+                        s_app.executeSQLnoQueryOdbc(sql1, tipo, codice, nome_file, exp_doc, exp_tipo, exp_codice)
                     Next
                 End If
             Else
@@ -1171,6 +1177,7 @@ Public Class Form1
             s_app.ChiudiConnessioneOdbc()
             s_app = Nothing
         Catch ex As Exception
+            s_app.disposeAll()
             Generale.WriteLog("Errore: " & ex.ToString & "-> " & sql, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             Generale.WriteLog("sottoprocesso importa_all terminato" & vbCr, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             Return

@@ -158,8 +158,8 @@ Module Module1
         Dim m_lista As ArrayList
         m_pref = ""
         carica_pref = ""
+        Dim sql_tipo As New SQLVFP.SQLVFP
         Try
-            Dim sql_tipo As New SQLVFP.SQLVFP
             sql_tipo.InstanziaOdbc(table_path)
             sql_tipo.ApriConnessioneOdbc()
 
@@ -184,6 +184,7 @@ Module Module1
             sql_tipo = Nothing
 
         Catch ex As Exception
+            sql_tipo.disposeAll()
             SQLVFP.Generale.WriteLog("Errore: " & ex.ToString() & "-> " & mq, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             SQLVFP.Generale.WriteLog("sottoprocesso Carica_lista terminato" & vbCr, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             Exit Function
@@ -240,12 +241,12 @@ Module Module1
         End If
 
 
+        Dim sql_esc As New SQLVFP.SQLVFP
         Try
-            Dim sql_esc As New SQLVFP.SQLVFP
             sql_esc.InstanziaOdbc(tablePath)
             sql_esc.ApriConnessioneOdbc()
-            msql1 = "insert into arc_doc (tipo, codice, nome_file, utente, macchina, data_creaz, data_last, nome_orig, note_doc, no_delete, no_import,no_modify,nome_app,modello) values (" & """" & to_tipo & """" & ", " & """" & to_codice & """" & ", " & """" & to_nome_file & """" & ", " & """" & to_utente & """" & ", " & """" & to_macchina & """" & ", {" & m_creaz_to & "}, {" & m_last_to & "}, " & """" & to_nome_orig & """" & ", " & """" & to_note_doc & """" & "," & to_no_delete & ", " & to_no_import & ", " & to_no_modify & ",""" & to_nome_app & """, """ & to_modello & """" & ")"
-            sql_esc.executeSQLnoQueryOdbc(msql1)
+            msql1 = "insert into arc_doc (tipo, codice, nome_file, utente, macchina, data_creaz, data_last, nome_orig, note_doc, no_delete, no_import,no_modify,nome_app,modello) values (?, ?, ?, ?, ?, {" & m_creaz_to & "}, {" & m_last_to & "}, ?, ?," & to_no_delete & ", " & to_no_import & ", " & to_no_modify & ",?, ?)"
+            sql_esc.executeSQLnoQueryOdbc(msql1, to_tipo, to_codice, to_nome_file, to_utente, to_macchina, to_nome_orig, to_note_doc, to_nome_app, to_modello)
             If sql_esc.getLastError() IsNot Nothing Then
                 SQLVFP.Generale.WriteLog("Errore: " & sql_esc.getLastError(), "E", True, Prefisso_log, S_log, T_log, percorso, Mia_App)
                 SQLVFP.Generale.WriteLog("sottoprocesso metti_in_lista terminato" & vbCr, "E", True, Prefisso_log, S_log, T_log, percorso, Mia_App)
@@ -257,6 +258,7 @@ Module Module1
             sql_esc = Nothing
 
         Catch ex As Exception
+            sql_esc.disposeAll()
             SQLVFP.Generale.WriteLog("Errore: " & ex.ToString() & "-> " & msql1, "E", True, Prefisso_log, S_log, T_log, percorso, Mia_App)
             SQLVFP.Generale.WriteLog("sottoprocesso metti_in_lista terminato" & vbCr, "E", True, Prefisso_log, S_log, T_log, percorso, Mia_App)
             Return False
@@ -281,13 +283,13 @@ Module Module1
         Dim m_lista As ArrayList
         Dim app_doc As String
         Dim app_str
+        Dim sql_esc As New SQLVFP.SQLVFP
         Try
-            Dim sql_esc As New SQLVFP.SQLVFP
             sql_esc.InstanziaOdbc(tablePath)
             sql_esc.ApriConnessioneOdbc()
 
-            n_orig = "select nome_file from arc_doc where tipo='" & exp_tipo & "' and codice='" & exp_codice & "'"
-            m_lista = sql_esc.executeSQLQueryOdbc(n_orig)
+            n_orig = "select nome_file from arc_doc where tipo=? and codice=?"
+            m_lista = sql_esc.executeSQLQueryOdbc(n_orig, False, exp_tipo, exp_codice)
 
             If Not m_lista Is Nothing Then
                 If m_lista.Count > 0 Then
@@ -329,8 +331,8 @@ Module Module1
                             Kill(mpathsource)
 
                         End If
-                        n_dest = "update arc_doc SET tipo = """ & to_tipo & """,codice= """ & to_codice & """,nome_file=""" & app_doc & """,note_doc=""" & to_note & """,utente=""" & Utente & """ where nome_file= """ & exp_doc & """ and tipo=""" & exp_tipo & """ and codice=""" & exp_codice & """"
-                        sql_esc.executeSQLnoQueryOdbc(n_dest)
+                        n_dest = "update arc_doc SET tipo = ?,codice= ?,nome_file=?,note_doc=?,utente=? where nome_file= ? and tipo=? and codice=?"
+                        sql_esc.executeSQLnoQueryOdbc(n_dest, to_tipo, to_codice, app_doc, to_note, Utente, exp_doc, exp_tipo, exp_codice)
 
                     Next j
                 End If
@@ -347,6 +349,7 @@ Module Module1
             sql_esc.ChiudiConnessioneOdbc()
             sql_esc = Nothing
         Catch ex As Exception
+            sql_esc.disposeAll()
             SQLVFP.Generale.WriteLog("Errore: " & ex.ToString() & "-> " & n_orig, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             SQLVFP.Generale.WriteLog("sottoprocesso importa_all terminato" & vbCr, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             Return False
@@ -354,7 +357,7 @@ Module Module1
 
         mpathsource = percorso & "\attachments\Archiviazione Documentale\" & exp_tipo & "\" & exp_codice
 
-        If Dir(mpathsource & "\*.*") = "" Then IO.Directory.Delete(mpathsource)
+        If IO.Directory.Exists(mpathsource) AndAlso Dir(mpathsource & "\*.*") = "" Then IO.Directory.Delete(mpathsource)
 
         Return True
     End Function
@@ -363,13 +366,13 @@ Module Module1
         Dim m_del As String = Nothing
         Dim n_cart
         n_cart = percorso & "\attachments\Archiviazione Documentale\" & tipo & "\" & codice
+        Dim sql_esc As New SQLVFP.SQLVFP
         Try
 
-            Dim sql_esc As New SQLVFP.SQLVFP
             sql_esc.InstanziaOdbc(tablePath)
             sql_esc.ApriConnessioneOdbc()
-            m_del = "delete from arc_doc where tipo=""" & tipo & """ and codice=""" & codice & """"
-            Dim m_lista As ArrayList = sql_esc.executeSQLQueryOdbc(m_del)
+            m_del = "delete from arc_doc where tipo=? and codice=?"
+            Dim m_lista As ArrayList = sql_esc.executeSQLQueryOdbc(m_del, False, tipo, codice)
             If sql_esc.getLastError() IsNot Nothing Then
                 SQLVFP.Generale.WriteLog("Errore: " & sql_esc.getLastError(), "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
                 SQLVFP.Generale.WriteLog("sottoprocesso bomba_doc terminato" & vbCr, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
@@ -382,6 +385,7 @@ Module Module1
             SQLVFP.Generale.mykill_dir(n_cart & "\", False)
             IO.Directory.Delete(percorso & "\attachments\Archiviazione Documentale\" & tipo & "\" & codice)
         Catch ex As Exception
+            If sql_esc IsNot Nothing Then sql_esc.disposeAll()
             SQLVFP.Generale.WriteLog("Errore: " & ex.ToString() & "-> " & m_del, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             SQLVFP.Generale.WriteLog("sottoprocesso bomba_doc terminato" & vbCr, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             Return False
@@ -397,13 +401,13 @@ Module Module1
         mpath = percorso & "\attachments\Archiviazione Documentale\" & tipo & "\" & codice
         Dim appdoc, err_r As String
 
+        Dim sql_tipo As New SQLVFP.SQLVFP
         Try
-            Dim sql_tipo As New SQLVFP.SQLVFP
             sql_tipo.InstanziaOdbc(tablePath)
             sql_tipo.ApriConnessioneOdbc()
 
-            mq = "select nome_file from arc_doc where tipo='" & tipo & "' and codice='" & codice & "'"
-            m_lista = sql_tipo.executeSQLQueryOdbc(mq)
+            mq = "select nome_file from arc_doc where tipo=? and codice=?"
+            m_lista = sql_tipo.executeSQLQueryOdbc(mq, False, tipo, codice)
             appdoc = ""
             listadoc = ""
             If Not m_lista Is Nothing Then
@@ -430,6 +434,7 @@ Module Module1
             sql_tipo.ChiudiConnessioneOdbc()
             sql_tipo = Nothing
         Catch ex As Exception
+            sql_tipo.disposeAll()
             SQLVFP.Generale.WriteLog("Errore: " & ex.ToString() & "-> " & mq, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             SQLVFP.Generale.WriteLog("sottoprocesso importa_all terminato" & vbCr, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             Return -1
@@ -443,14 +448,14 @@ Module Module1
         Dim m_lista As ArrayList
         nomefile = LCase(nomefile)
         fileorig = LCase(fileorig)
+        Dim sql_tipo As New SQLVFP.SQLVFP
         Try
-            Dim sql_tipo As New SQLVFP.SQLVFP
             sql_tipo.InstanziaOdbc(tablePath)
             sql_tipo.ApriConnessioneOdbc()
             ''keyword to lower case
 
-            mq = "select nome_file from arc_doc where tipo='" & tipo & "' and codice='" & codice & "' and lower(nome_file)='" & nomefile & "' and lower(nome_orig)='" & fileorig & "'"
-            m_lista = sql_tipo.executeSQLQueryOdbc(mq)
+            mq = "select nome_file from arc_doc where tipo=? and codice=? and lower(nome_file)=? and lower(nome_orig)=?"
+            m_lista = sql_tipo.executeSQLQueryOdbc(mq, False, tipo, codice, nomefile, fileorig)
             If Not m_lista Is Nothing Then
                 cerca_doc = m_lista.Count
             Else
@@ -467,6 +472,7 @@ Module Module1
             sql_tipo.ChiudiConnessioneOdbc()
             sql_tipo = Nothing
         Catch ex As Exception
+            sql_tipo.disposeAll()
             SQLVFP.Generale.WriteLog("Errore: " & ex.ToString() & "-> " & mq, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             SQLVFP.Generale.WriteLog("sottoprocesso importa_all terminato" & vbCr, "E", False, Prefisso_log, S_log, T_log, percorso, Mia_App)
             Return -1
@@ -506,6 +512,7 @@ Module Module1
         If kkk Is Nothing Then
             Return False
         Else
+            kkk.Close()
             Return True
         End If
     End Function
@@ -524,6 +531,7 @@ Module Module1
         If kkk Is Nothing Then
             Return False
         Else
+            kkk.Close()
             Return True
         End If
     End Function

@@ -191,12 +191,18 @@ Public Class SQLVFP
         Return rArrayList
     End Function
 
-    Public Function executeSQLnoQueryOdbc(ByVal sqlStr As String) As Boolean
+    ''' <summary>
+    ''' parametri fill the ? markers of sqlStr, in order; Nothing goes in as an empty string.
+    ''' </summary>
+    Public Function executeSQLnoQueryOdbc(ByVal sqlStr As String, ByVal ParamArray parametri() As Object) As Boolean
         Dim cmd As OdbcCommand
         cmd = New OdbcCommand
         Try
             cmd.Connection = Me.odbcConn
             cmd.CommandText = sqlStr
+            For Each parametro As Object In parametri
+                cmd.Parameters.AddWithValue("", If(parametro, ""))
+            Next
             cmd.ExecuteNonQuery()
             Return True
         Catch ex As Odbc.OdbcException
@@ -269,7 +275,7 @@ Public Class SQLVFP
     Public Function executeSQLQueryOdbc(ByVal sqlStr As String) As ArrayList
         Return Me.executeSQLQueryOdbc(sqlStr, False)
     End Function
-    Public Function executeSQLQueryOdbc(ByVal sqlStr As String, ByVal conIntestazione As Boolean) As System.Collections.ArrayList
+    Public Function executeSQLQueryOdbc(ByVal sqlStr As String, ByVal conIntestazione As Boolean, ByVal ParamArray parametri() As Object) As System.Collections.ArrayList
 
         ' Restituisce un arraylist contenente collection con
         ' intestazione in chiave e valori nel capo campo
@@ -291,6 +297,9 @@ Public Class SQLVFP
         Try
             cmd.Connection = Me.odbcConn
             cmd.CommandText = sqlStr
+            For Each parametro As Object In parametri
+                cmd.Parameters.AddWithValue("", If(parametro, ""))
+            Next
             dr = cmd.ExecuteReader
             If dr.HasRows Then
                 While dr.Read
