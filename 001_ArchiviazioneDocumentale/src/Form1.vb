@@ -339,13 +339,13 @@ Public Class Form1
             Else
                 If Directory.Exists(attach_dir) = False Then Directory.CreateDirectory(attach_dir)
             End If
-            metti_in_lista(nome_file, "NUOVO")
-            clear_grid(DG_Nomi_File_arc)
-            Carica_lista(tipo, codice, DG_Nomi_File_arc)
             attach_file = attach_dir & "\" & nome_file
             word_file.Visible = True
             word_doc = word_file.Documents.Add
             word_doc.SaveAs(attach_file, 0)
+            metti_in_lista(nome_file, "NUOVO")
+            clear_grid(DG_Nomi_File_arc)
+            Carica_lista(tipo, codice, DG_Nomi_File_arc)
             word_file.Activate()
             word_doc = Nothing
             word_file = Nothing
@@ -377,12 +377,12 @@ Public Class Form1
             Else
                 If Directory.Exists(attach_dir) = False Then Directory.CreateDirectory(attach_dir)
             End If
-            metti_in_lista(nome_file, "NUOVO")
-            clear_grid(DG_Nomi_File_arc)
-            Carica_lista(tipo, codice, DG_Nomi_File_arc)
             attach_file = attach_dir & "\" & nome_file
             xls_doc.Visible = True
             xls_doc.Workbooks.Add.SaveAs(attach_file, 56)
+            metti_in_lista(nome_file, "NUOVO")
+            clear_grid(DG_Nomi_File_arc)
+            Carica_lista(tipo, codice, DG_Nomi_File_arc)
             xls_sheet = Nothing
             xls_doc = Nothing
         ElseIf val_dialog_result = "POWERPOINT" Then 'apri documento powerpoint
@@ -412,14 +412,14 @@ Public Class Form1
             Else
                 If Directory.Exists(attach_dir) = False Then Directory.CreateDirectory(attach_dir)
             End If
-            metti_in_lista(nome_file, "NUOVO")
-            clear_grid(DG_Nomi_File_arc)
-            Carica_lista(tipo, codice, DG_Nomi_File_arc)
 
             attach_file = attach_dir & "\" & nome_file
             ppt_doc.Visible = True
             ppt_presentation = ppt_doc.Presentations.Add(True)
             ppt_presentation.SaveAs(attach_file, Microsoft.Office.Interop.PowerPoint.PpSaveAsFileType.ppSaveAsPresentation)
+            metti_in_lista(nome_file, "NUOVO")
+            clear_grid(DG_Nomi_File_arc)
+            Carica_lista(tipo, codice, DG_Nomi_File_arc)
             ppt_presentation = Nothing
             ppt_doc = Nothing
         ElseIf val_dialog_result = "PUBLISHER" Then 'apri documento publisher
@@ -448,12 +448,12 @@ Public Class Form1
             Else
                 If Directory.Exists(attach_dir) = False Then Directory.CreateDirectory(attach_dir)
             End If
-            metti_in_lista(nome_file, "NUOVO")
-            clear_grid(DG_Nomi_File_arc)
-            Carica_lista(tipo, codice, DG_Nomi_File_arc)
             attach_file = attach_dir & "\" & nome_file
             pub_doc.ActiveWindow.Visible = True
             pub_doc.ActiveDocument.SaveAs(attach_file, Microsoft.Office.Interop.Publisher.PbFileFormat.pbFilePublication, True)
+            metti_in_lista(nome_file, "NUOVO")
+            clear_grid(DG_Nomi_File_arc)
+            Carica_lista(tipo, codice, DG_Nomi_File_arc)
             pub_file = Nothing
             pub_doc = Nothing
         ElseIf val_dialog_result = "WRITE" Then
@@ -479,9 +479,6 @@ Public Class Form1
             Else
                 If Directory.Exists(attach_dir) = False Then Directory.CreateDirectory(attach_dir)
             End If
-            metti_in_lista(nome_file, "NUOVO")
-            clear_grid(DG_Nomi_File_arc)
-            Carica_lista(tipo, codice, DG_Nomi_File_arc)
             attach_file = attach_dir & "\" & nome_file
             Dim myFile As Object
             Dim myFileName As String
@@ -491,6 +488,9 @@ Public Class Form1
                      OOoTools.dummyArray)
             myFile.storeToURL(myFileName, OOoTools.dummyArray)
             System.Threading.Thread.Sleep(200)
+            metti_in_lista(nome_file, "NUOVO")
+            clear_grid(DG_Nomi_File_arc)
+            Carica_lista(tipo, codice, DG_Nomi_File_arc)
             myFile.Close(True)
             myFile = Nothing
             myFile = OOoTools.StarDesktop.loadComponentFromURL(myFileName, "_blank", 0, OOoTools.dummyArray)
@@ -518,9 +518,6 @@ Public Class Form1
             Else
                 If Directory.Exists(attach_dir) = False Then Directory.CreateDirectory(attach_dir)
             End If
-            metti_in_lista(nome_file, "NUOVO")
-            clear_grid(DG_Nomi_File_arc)
-            Carica_lista(tipo, codice, DG_Nomi_File_arc)
             attach_file = attach_dir & "\" & nome_file
             Dim myFile As Object
             Dim mySheet As Object
@@ -531,6 +528,9 @@ Public Class Form1
                      OOoTools.dummyArray)
             myFile.storeToURL(myFileName, OOoTools.dummyArray)
             System.Threading.Thread.Sleep(200)
+            metti_in_lista(nome_file, "NUOVO")
+            clear_grid(DG_Nomi_File_arc)
+            Carica_lista(tipo, codice, DG_Nomi_File_arc)
             myFile.Close(True)
             myFile = Nothing
             myFile = OOoTools.StarDesktop.loadComponentFromURL(myFileName, "_blank", 0, OOoTools.dummyArray)
@@ -1189,12 +1189,12 @@ Public Class Form1
         Dim nome_file_new As String = ""
         Dim new_nome_file As String = ""
         If nome_file = "" Then Exit Sub
-        estensione = nome_file.Substring(nome_file.LastIndexOf("."))
+        estensione = Path.GetExtension(nome_file)
         If File.Exists(attach_dir & "\" & nome_file) = True Then
             If exp_all Or exp_one Then
                 Do
                     new_nome_file = "(" & n & ")" & estensione
-                    nome_file_new = nome_file.Replace(estensione, new_nome_file)
+                    nome_file_new = If(estensione = "", nome_file & new_nome_file, nome_file.Replace(estensione, new_nome_file))
 
                     If Directory.Exists(attach_dir) = False Then Directory.CreateDirectory(attach_dir)
                     If File.Exists(attach_dir & "\" & nome_file_new) = False Then
@@ -1208,7 +1208,7 @@ Public Class Form1
                 If MsgBox("Documento presente proseguo ?", MsgBoxStyle.YesNo, "Esistenza Documento") = MsgBoxResult.Yes Then
                     Do
                         new_nome_file = "(" & n & ")" & estensione
-                        nome_file_new = nome_file.Replace(estensione, new_nome_file)
+                        nome_file_new = If(estensione = "", nome_file & new_nome_file, nome_file.Replace(estensione, new_nome_file))
 
                         If Directory.Exists(attach_dir) = False Then Directory.CreateDirectory(attach_dir)
                         If File.Exists(attach_dir & "\" & nome_file_new) = False Then
@@ -1250,7 +1250,7 @@ Public Class Form1
         Dim file_orig As String = ""
         nome_file = importa_file(file_orig)
         If nome_file = "" Then Exit Sub
-        estensione = nome_file.Substring(nome_file.LastIndexOf("."))
+        estensione = Path.GetExtension(nome_file)
         Dim nome_n As String
         Do
 
@@ -1312,7 +1312,7 @@ Public Class Form1
             .Title = "Salva con nome"
             .CheckFileExists = False
             .OverwritePrompt = False
-            .DefaultExt = estensione.Substring(1)
+            .DefaultExt = Mid(estensione, 2)
         End With
         If dialog.ShowDialog = Windows.Forms.DialogResult.OK Then
             strFileName = dialog.FileName

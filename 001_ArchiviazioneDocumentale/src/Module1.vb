@@ -303,12 +303,12 @@ Module Module1
                         Dim var_str As String
                         Dim x
 
-                        var_str = app_doc.Substring(app_doc.LastIndexOf("."))
+                        var_str = IO.Path.GetExtension(app_doc)
 
                         If System.IO.File.Exists(mpathdest & "\" & app_doc) Then
                             Do
                                 x = "(" & contatore & ")" & var_str
-                                app_str = app_doc.Replace(var_str, x)
+                                app_str = If(var_str = "", app_doc & x, app_doc.Replace(var_str, x))
 
                                 If Not System.IO.Directory.Exists(mpathdest) Then
                                     System.IO.Directory.CreateDirectory(mpathdest)
