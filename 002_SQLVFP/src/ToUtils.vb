@@ -15,7 +15,7 @@ Public Module ToUtils
     Public Const LOG_TYPE_CANCELLAZIONE As Char = "C"c
     Public Const LOG_TYPE_DATI_INCOERENTI As Char = "D"c
     Public Const LOG_TYPE_ERRORE As Char = "E"c
-    Public Const LOG_TYPE_CONIFUGRAZIONE As Char = "E"c
+    Public Const LOG_TYPE_CONIFUGRAZIONE As Char = "F"c
     Public Const LOG_TYPE_CONFIGURAZIONE_ERRORE As Char = "G"c
     Public Const LOG_TYPE_GUASTO_HARDWARE As Char = "H"c
     Public Const LOG_TYPE_INFO As Char = "I"c
