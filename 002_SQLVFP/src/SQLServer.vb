@@ -84,7 +84,7 @@ Public Class SQLServer
         ' intestazione in chiave e valori nel capo campo
         ' e il record come elemento dell'arraylist.
 
-        ' Se il risultato della query č vuoto allora la
+        ' Se il risultato della query è vuoto allora la
         ' funzione ritorna un ArrayList vuoto
 
         Dim rArrayList As New System.Collections.ArrayList

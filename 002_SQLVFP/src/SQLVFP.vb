@@ -140,7 +140,7 @@ Public Class SQLVFP
         ' intestazione in chiave e valori nel capo campo
         ' e il record come elemento dell'arraylist.
 
-        ' Se il risultato della query č vuoto allora la
+        ' Se il risultato della query è vuoto allora la
         ' funzione ritorna un ArrayList vuoto
 
         Dim rArrayList As New System.Collections.ArrayList
@@ -224,7 +224,7 @@ Public Class SQLVFP
         ' intestazione in chiave e valori nel capo campo
         ' e il record come elemento dell'arraylist.
         ' Solo il primo record con valore diverso nella colonna passata
-        ' Se il risultato della query č vuoto allora la
+        ' Se il risultato della query è vuoto allora la
         ' funzione ritorna un ArrayList vuoto
 
         Dim rArrayList As New System.Collections.ArrayList
@@ -283,7 +283,7 @@ Public Class SQLVFP
         Dim primoGiro As Boolean
         If conIntestazione Then primoGiro = True
 
-        ' Se il risultato della query č vuoto allora la
+        ' Se il risultato della query è vuoto allora la
         ' funzione ritorna un ArrayList vuoto
 
         Dim rArrayList As New System.Collections.ArrayList
@@ -343,7 +343,7 @@ Public Class SQLVFP
         ' e un collection con intestazione in chiave e valori nel capo campo con
         ' la chiave data 
 
-        ' Se il risultato della query č vuoto allora la
+        ' Se il risultato della query è vuoto allora la
         ' funzione ritorna una collection vuota
 
         Dim rCollection As New Collection
