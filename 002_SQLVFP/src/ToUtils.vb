@@ -171,23 +171,23 @@ Public Module ToUtils
     ''' back unchanged.
     ''' </summary>
     Public Function getNumPiazzFromGlb(ByVal num_piazz_glb As Long) As Long
-        If num_piazz_glb > CLng(SOGLIA_TAVOLI) Then
-            Return CLng(num_piazz_glb - CLng(SOGLIA_TAVOLI))
+        If num_piazz_glb > SOGLIA_TAVOLI Then
+            Return num_piazz_glb - SOGLIA_TAVOLI
         Else
-            If num_piazz_glb > CLng(SOGLIA_RESIDENCE) Then
-                Return CLng(num_piazz_glb - CLng(SOGLIA_RESIDENCE))
+            If num_piazz_glb > SOGLIA_RESIDENCE Then
+                Return num_piazz_glb - SOGLIA_RESIDENCE
             Else
-                If num_piazz_glb > CLng(SOGLIA_OMBRELLONI) Then
-                    Return CLng(num_piazz_glb - CLng(SOGLIA_OMBRELLONI))
+                If num_piazz_glb > SOGLIA_OMBRELLONI Then
+                    Return num_piazz_glb - SOGLIA_OMBRELLONI
                 Else
-                    If num_piazz_glb > CLng(SOGLIA_CABINE) Then
-                        Return CLng(num_piazz_glb - CLng(SOGLIA_CABINE))
+                    If num_piazz_glb > SOGLIA_CABINE Then
+                        Return num_piazz_glb - SOGLIA_CABINE
                     Else
-                        If num_piazz_glb > CLng(SOGLIA_CAMERE) Then
-                            Return CLng(num_piazz_glb - CLng(SOGLIA_CAMERE))
+                        If num_piazz_glb > SOGLIA_CAMERE Then
+                            Return num_piazz_glb - SOGLIA_CAMERE
                         Else
-                            If num_piazz_glb > CLng(SOGLIA_BUNGALOW) Then
-                                Return CLng(num_piazz_glb - CLng(SOGLIA_BUNGALOW))
+                            If num_piazz_glb > SOGLIA_BUNGALOW Then
+                                Return num_piazz_glb - SOGLIA_BUNGALOW
                             Else
                                 If num_piazz_glb > 0 Then
                                     Return num_piazz_glb
@@ -205,22 +205,22 @@ Public Module ToUtils
     ''' Kind letter for a global number. Zero or negative gives "".
     ''' </summary>
     Public Function getRifFromGlb(ByVal num_piazz_glb As Long) As String
-        If num_piazz_glb > CLng(SOGLIA_TAVOLI) Then
+        If num_piazz_glb > SOGLIA_TAVOLI Then
             Return "T"
         Else
-            If num_piazz_glb > CLng(SOGLIA_RESIDENCE) Then
+            If num_piazz_glb > SOGLIA_RESIDENCE Then
                 Return "R"
             Else
-                If num_piazz_glb > CLng(SOGLIA_OMBRELLONI) Then
+                If num_piazz_glb > SOGLIA_OMBRELLONI Then
                     Return "O"
                 Else
-                    If num_piazz_glb > CLng(SOGLIA_CABINE) Then
+                    If num_piazz_glb > SOGLIA_CABINE Then
                         Return "C"
                     Else
-                        If num_piazz_glb > CLng(SOGLIA_CAMERE) Then
+                        If num_piazz_glb > SOGLIA_CAMERE Then
                             Return "A"
                         Else
-                            If num_piazz_glb > CLng(SOGLIA_BUNGALOW) Then
+                            If num_piazz_glb > SOGLIA_BUNGALOW Then
                                 Return "B"
                             Else
                                 If num_piazz_glb > 0 Then
