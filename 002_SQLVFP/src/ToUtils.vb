@@ -87,7 +87,7 @@ Public Module ToUtils
     End Function
 
     Public Function TOWriteErr(ByRef logstr As String, ByRef tipolog As String, ByRef pathDbf As String, ByRef sqlObj As SQLVFP, Optional ByRef Prg_Chiamate As String = "") As Boolean
-        Dim wasPassed As Boolean
+        Dim createdHere As Boolean
         Dim Data As Date
         Dim strErr, sStrData, sStrOra As String
         Dim l As Integer
@@ -95,17 +95,16 @@ Public Module ToUtils
         Dim sBlocco As String
         Dim flagReturn As Boolean = False
         Try
-            ' wasPassed is True only for an object created here, and only that one is disposed
-            ' before returning. An object passed in stays open.
+            ' Only an object created here is disposed before returning; one passed in stays open.
             If sqlObj Is Nothing Then
                 sqlObj = New SQLVFP
-                wasPassed = True
+                createdHere = True
             End If
             ' If the table can't be opened, the failure goes to the local log file and nothing
             ' is inserted.
             If Not sqlObj.preparaPreQuery(pathDbf, False) Then
                 TOWriteLog("Errore:" & sqlObj.getLastError(), My.Application.Info.AssemblyName)
-                If wasPassed Then
+                If createdHere Then
                     sqlObj.disposeAll()
                     sqlObj = Nothing
                 End If
@@ -159,7 +158,7 @@ Public Module ToUtils
             TOWriteLog(logstr, My.Application.Info.AssemblyName)
             TOWriteLog(excInfo.ToString(), My.Application.Info.AssemblyName)
         End Try
-        If wasPassed Then
+        If createdHere Then
             sqlObj.disposeAll()
             sqlObj = Nothing
         End If
@@ -311,29 +310,29 @@ Public Module ToUtils
     ''' Example: C:\Users\name\Documents\ gives C:\Users\name\sfera.
     ''' </summary>
     Public Function getTmpDirForTO() As String
-        Dim registry As String
+        Dim folder As String
         Dim position As Integer
-        registry = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) & "\"
-        position = registry.ToLower.IndexOf("\" & System.Environment.UserName.ToLower & "\")
+        folder = System.Environment.GetFolderPath(System.Environment.SpecialFolder.Personal) & "\"
+        position = folder.ToLower.IndexOf("\" & System.Environment.UserName.ToLower & "\")
         ' position must be above 0, so a match at the very start of the path is ignored.
         If position > 0 Then
-            registry = registry.Substring(0, position + System.Environment.UserName.ToLower.Length + 1)
+            folder = folder.Substring(0, position + System.Environment.UserName.ToLower.Length + 1)
         Else
             ' If the user name isn't in the path, the parent of a temp or tmp folder plus the
             ' user name is used. Failing that, the Documents path plus the user name.
-            position = registry.ToLower.IndexOf("\temp")
+            position = folder.ToLower.IndexOf("\temp")
             If position > 0 Then
-                registry = registry.Substring(0, position + 1) & System.Environment.UserName.ToLower
+                folder = folder.Substring(0, position + 1) & System.Environment.UserName.ToLower
             Else
-                position = registry.ToLower.IndexOf("\tmp")
+                position = folder.ToLower.IndexOf("\tmp")
                 If position > 0 Then
-                    registry = registry.Substring(0, position + 1) & System.Environment.UserName.ToLower
+                    folder = folder.Substring(0, position + 1) & System.Environment.UserName.ToLower
                 Else
-                    registry = registry & System.Environment.UserName.ToLower
+                    folder = folder & System.Environment.UserName.ToLower
                 End If
             End If
         End If
-        Return registry & "\sfera"
+        Return folder & "\sfera"
     End Function
 
     Public Function getCommonDirForTO() As String
