@@ -79,9 +79,7 @@ Module Module1
 
     Public Sub preparazioneAllaGestioneEccezioniNonGestite()
         ' Collego la gestione degli errori globale
-        Dim currentDomain As AppDomain
-        currentDomain = AppDomain.CurrentDomain
-        AddHandler currentDomain.UnhandledException, AddressOf MYExHandler
+        AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf MYExHandler
         AddHandler Application.ThreadException, AddressOf MYThreadHandler
     End Sub
 
@@ -300,15 +298,15 @@ Module Module1
                         mpathsource = percorso & "\attachments\Archiviazione Documentale\" & exp_tipo & "\" & exp_codice & "\" & app_doc
 
                         Dim contatore As Integer = 0
-                        Dim var_str As String
-                        Dim x
+                        Dim estensione As String
+                        Dim suffisso
 
-                        var_str = IO.Path.GetExtension(app_doc)
+                        estensione = IO.Path.GetExtension(app_doc)
 
                         If System.IO.File.Exists(mpathdest & "\" & app_doc) Then
                             Do
-                                x = "(" & contatore & ")" & var_str
-                                app_str = If(var_str = "", app_doc & x, app_doc.Replace(var_str, x))
+                                suffisso = "(" & contatore & ")" & estensione
+                                app_str = If(estensione = "", app_doc & suffisso, app_doc.Replace(estensione, suffisso))
 
                                 If Not System.IO.Directory.Exists(mpathdest) Then
                                     System.IO.Directory.CreateDirectory(mpathdest)
@@ -506,13 +504,12 @@ Module Module1
             Case MSApp.Powerpoint : app_str = "Powerpoint.Application"
             Case MSApp.Publisher : app_str = "Publisher.Application"
         End Select
-        Dim bbb As Microsoft.Win32.RegistryKey = Registry.ClassesRoot
-        Dim kkk As Microsoft.Win32.RegistryKey = bbb.OpenSubKey(app_str)
+        Dim chiave As Microsoft.Win32.RegistryKey = Registry.ClassesRoot.OpenSubKey(app_str)
 
-        If kkk Is Nothing Then
+        If chiave Is Nothing Then
             Return False
         Else
-            kkk.Close()
+            chiave.Close()
             Return True
         End If
     End Function
@@ -525,13 +522,12 @@ Module Module1
             Case OpenApp.Ppt : app_str = "OpenOffice.Ppt"
 
         End Select
-        Dim bbb As Microsoft.Win32.RegistryKey = Registry.ClassesRoot
-        Dim kkk As Microsoft.Win32.RegistryKey = bbb.OpenSubKey(app_str)
+        Dim chiave As Microsoft.Win32.RegistryKey = Registry.ClassesRoot.OpenSubKey(app_str)
 
-        If kkk Is Nothing Then
+        If chiave Is Nothing Then
             Return False
         Else
-            kkk.Close()
+            chiave.Close()
             Return True
         End If
     End Function
