@@ -98,8 +98,8 @@ Public Class Form1
     Private Sub DG_Nomi_File_arc_CellContentDoubleClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DG_Nomi_File_arc.CellContentDoubleClick
         Dim row As Integer = DG_Nomi_File_arc.CurrentRow.Index
         Dim nomeapp = DG_Nomi_File_arc.Rows(row).Cells(10).Value
-        Dim bdelimport = DG_Nomi_File_arc.Rows(row).Cells(9).Value
-        If bdelimport Then Return
+        Dim bnomod = DG_Nomi_File_arc.Rows(row).Cells(9).Value
+        If bnomod Then Return
         If Trim(nomeapp) = "" Then
             apri_doc_standard()
         Else
@@ -315,8 +315,8 @@ Public Class Form1
         Dim val_dialog_result As String = id_nuovo.DResult
         If val_dialog_result = "WORD" Then 'apri documento word
             Dim word_doc As Microsoft.Office.Interop.Word.Document
-            Dim word_file As Microsoft.Office.Interop.Word.Application
-            word_file = CreateObject("Word.Application")
+            Dim word_app As Microsoft.Office.Interop.Word.Application
+            word_app = CreateObject("Word.Application")
             nome_file = id_nuovo.T_Nome_file.Text & ".doc"
             Dim attach_file As String
             Dim arc_num As Integer
@@ -340,21 +340,21 @@ Public Class Form1
                 If Directory.Exists(attach_dir) = False Then Directory.CreateDirectory(attach_dir)
             End If
             attach_file = attach_dir & "\" & nome_file
-            word_file.Visible = True
-            word_doc = word_file.Documents.Add
+            word_app.Visible = True
+            word_doc = word_app.Documents.Add
             word_doc.SaveAs(attach_file, 0)
             metti_in_lista(nome_file, "NUOVO")
             clear_grid(DG_Nomi_File_arc)
             Carica_lista(tipo, codice, DG_Nomi_File_arc)
-            word_file.Activate()
+            word_app.Activate()
             word_doc = Nothing
-            word_file = Nothing
+            word_app = Nothing
 
 
         ElseIf val_dialog_result = "EXCELL" Then
-            Dim xls_doc As Microsoft.Office.Interop.Excel.Application
+            Dim xls_app As Microsoft.Office.Interop.Excel.Application
             Dim xls_sheet As Microsoft.Office.Interop.Excel.Worksheet
-            xls_doc = CreateObject("Excel.Application")
+            xls_app = CreateObject("Excel.Application")
             nome_file = id_nuovo.T_Nome_file.Text & ".xls"
             Dim attach_file As String
             Dim arc_num As Integer
@@ -378,18 +378,18 @@ Public Class Form1
                 If Directory.Exists(attach_dir) = False Then Directory.CreateDirectory(attach_dir)
             End If
             attach_file = attach_dir & "\" & nome_file
-            xls_doc.Visible = True
-            xls_doc.Workbooks.Add.SaveAs(attach_file, 56)
+            xls_app.Visible = True
+            xls_app.Workbooks.Add.SaveAs(attach_file, 56)
             metti_in_lista(nome_file, "NUOVO")
             clear_grid(DG_Nomi_File_arc)
             Carica_lista(tipo, codice, DG_Nomi_File_arc)
             xls_sheet = Nothing
-            xls_doc = Nothing
+            xls_app = Nothing
         ElseIf val_dialog_result = "POWERPOINT" Then 'apri documento powerpoint
 
-            Dim ppt_doc As Microsoft.Office.Interop.PowerPoint.Application
+            Dim ppt_app As Microsoft.Office.Interop.PowerPoint.Application
             Dim ppt_presentation As Microsoft.Office.Interop.PowerPoint.Presentation
-            ppt_doc = CreateObject("Powerpoint.Application")
+            ppt_app = CreateObject("Powerpoint.Application")
             nome_file = id_nuovo.T_Nome_file.Text & ".ppt"
             Dim attach_file As String
             Dim arc_num As Integer
@@ -414,18 +414,18 @@ Public Class Form1
             End If
 
             attach_file = attach_dir & "\" & nome_file
-            ppt_doc.Visible = True
-            ppt_presentation = ppt_doc.Presentations.Add(True)
+            ppt_app.Visible = True
+            ppt_presentation = ppt_app.Presentations.Add(True)
             ppt_presentation.SaveAs(attach_file, Microsoft.Office.Interop.PowerPoint.PpSaveAsFileType.ppSaveAsPresentation)
             metti_in_lista(nome_file, "NUOVO")
             clear_grid(DG_Nomi_File_arc)
             Carica_lista(tipo, codice, DG_Nomi_File_arc)
             ppt_presentation = Nothing
-            ppt_doc = Nothing
+            ppt_app = Nothing
         ElseIf val_dialog_result = "PUBLISHER" Then 'apri documento publisher
-            Dim pub_doc As Microsoft.Office.Interop.Publisher.Application
+            Dim pub_app As Microsoft.Office.Interop.Publisher.Application
             Dim pub_file As Microsoft.Office.Interop.Publisher.Document
-            pub_doc = CreateObject("Publisher.Application")
+            pub_app = CreateObject("Publisher.Application")
             nome_file = id_nuovo.T_Nome_file.Text & ".pub"
             Dim attach_file As String
             Dim arc_num As Integer
@@ -449,13 +449,13 @@ Public Class Form1
                 If Directory.Exists(attach_dir) = False Then Directory.CreateDirectory(attach_dir)
             End If
             attach_file = attach_dir & "\" & nome_file
-            pub_doc.ActiveWindow.Visible = True
-            pub_doc.ActiveDocument.SaveAs(attach_file, Microsoft.Office.Interop.Publisher.PbFileFormat.pbFilePublication, True)
+            pub_app.ActiveWindow.Visible = True
+            pub_app.ActiveDocument.SaveAs(attach_file, Microsoft.Office.Interop.Publisher.PbFileFormat.pbFilePublication, True)
             metti_in_lista(nome_file, "NUOVO")
             clear_grid(DG_Nomi_File_arc)
             Carica_lista(tipo, codice, DG_Nomi_File_arc)
             pub_file = Nothing
-            pub_doc = Nothing
+            pub_app = Nothing
         ElseIf val_dialog_result = "WRITE" Then
             nome_file = id_nuovo.T_Nome_file.Text & ".odt"
             Dim attach_file As String
@@ -1239,8 +1239,7 @@ Public Class Form1
         If (exp_all Or exp_one) And import_scelta Then
             Generale.mykill(file_orig, nome_file, 0)
         Else
-            Dim taca As MsgBoxResult = MsgBox("Cancello il file d'origine?", MsgBoxStyle.YesNo, "Eliminazione Origine")
-            If taca = MsgBoxResult.Yes Then Generale.mykill(file_orig, nome_file, 0)
+            If MsgBox("Cancello il file d'origine?", MsgBoxStyle.YesNo, "Eliminazione Origine") = MsgBoxResult.Yes Then Generale.mykill(file_orig, nome_file, 0)
         End If
     End Sub
     Sub importa_con_nome()
@@ -1352,8 +1351,7 @@ Public Class Form1
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
 
-        Dim retval As String = Directory.GetCurrentDirectory()
-        MsgBox(retval)
+        MsgBox(Directory.GetCurrentDirectory())
     End Sub
 
 
